@@ -69,7 +69,7 @@ Public Class Form1
                 Time = Today
                 ' A four-digit year is not cut by "00", so the folder name is year, month and day
                 ' run together.
-                Foru_name = Format(Year(Time), "00") & Format(Month(Time), "00") & Format(Day(Time), "00")
+                Foru_name = Format(Year(Time), "00") & Format(Month(Time), "00") & Format(DateAndTime.Day(Time), "00")
 
                 Foru_number = MAKE_FOLDER_NUMBER(Foru_name)
                 Hozon_file = MAKE_FOLDER(Foru_name, Foru_number)
@@ -187,7 +187,7 @@ Public Class Form1
                     OUTPUT_FILE(Format(j + 1, "000") & "," & Estim_Chikuseki(j), Hozon_file, Foru_name & "-" & Foru_number & "-Est.csv")           '想像
                 Next
                 ' This opens the new output folder once all files are written.
-                Process.Start(Hozon_file)
+                Process.Start("explorer.exe", """" & Hozon_file & """")
             Else
                 If Dice_Kazu_Jiyu <= 0 Or Dice_Kazu_Jiyu >= 100 Then
                     MsgBox("ダイスの個数エラー" & vbCrLf & "ダイスの個数は１～９９の整数にしてください")
