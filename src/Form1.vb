@@ -120,7 +120,7 @@ Public Class Form1
                             End If
                         Next
                         ' The trial ends on the first round where no die is marked critical.
-                        If Max_Dice = 10 Then                       'クリティカルした時
+                        If Max_Dice = 10 And Dice_Crit <= 10 Then                    'クリティカルした時
                             Crit_Nankai = Crit_Nankai + 1          'クリティカルした回数を１増やす
                         Else                                        'クリティカル値ではない。
                             j2 = False              'ループ抜け
