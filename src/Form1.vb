@@ -1,5 +1,5 @@
 Public Class Form1
-    Dim Dice_Kazu As Integer
+    Dim Dice_Kazu As Double
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dice_Kazu = Int(Val(F_Dice.Text))  'データ検証いらない
@@ -45,25 +45,24 @@ Public Class Form1
             Dice_Crit = Int(Val(F_Crit.Text))
 
             Trial_Number = Int(Val(F_Trial.Text))
-            ' Dice use indices 1 to Dice_Kazu_Jiyu, and slots 0 and the last one stay zero.
-            ReDim DICE(Dice_Kazu_Jiyu + 1)   '1から始める
-
-            Hozon_Bakahama = ""
-
-            For j = 0 To Dice_Kazu_Jiyu + 1
-                DICE(j) = 0
-                If j > 0 And j <= Dice_Kazu_Jiyu Then
-                    Hozon_Bakahama = Hozon_Bakahama & ",D" & j
-                End If
-            Next
-
-            For j = 0 To 99
-                Estim_Chikuseki(j) = 0
-            Next
-
             ' Dice 1 to 99, critical value 2 or more, trials 1 to 9999. Anything else shows the
             ' matching message and writes no files.
             If Dice_Kazu_Jiyu > 0 And Dice_Kazu_Jiyu < 100 And Dice_Crit > 1 And Trial_Number > 0 And Trial_Number <= 9999 Then
+                ' Dice use indices 1 to Dice_Kazu_Jiyu, and slots 0 and the last one stay zero.
+                ReDim DICE(Dice_Kazu_Jiyu + 1)   '1から始める
+
+                Hozon_Bakahama = ""
+
+                For j = 0 To Dice_Kazu_Jiyu + 1
+                    DICE(j) = 0
+                    If j > 0 And j <= Dice_Kazu_Jiyu Then
+                        Hozon_Bakahama = Hozon_Bakahama & ",D" & j
+                    End If
+                Next
+
+                For j = 0 To 99
+                    Estim_Chikuseki(j) = 0
+                Next
 
                 'フォルダ作る名前
                 Time = Today
@@ -83,6 +82,7 @@ Public Class Form1
                     OUTPUT_FILE("試行回数,命中判定,ダメージ", Hozon_file, Foru_name & "-" & Foru_number & "-Damage.csv")
                 End If
 
+                Randomize()
                 For Kaime = 1 To Trial_Number       '1回目
                     Crit_Nankai = 0 'クリティカルした回数
                     j2 = True
@@ -107,7 +107,6 @@ Public Class Form1
                                     Sentence = Sentence & ","
                                 End If
                             Else
-                                Randomize()
                                 DICE(j) = Int(Rnd() * 10) + 1
                                 Sentence = Sentence & "," & Format(DICE(j), "00")
                                 If DICE(j) >= Dice_Crit Then

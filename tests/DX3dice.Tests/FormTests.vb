@@ -136,6 +136,9 @@ Public Class FormTests
         Assert.Equal({name & "-Est.csv", name & "-Lite.csv", name & "-SuperLite.txt", name & ".csv"},
                      Directory.GetFiles(folder).Select(AddressOf Path.GetFileName).OrderBy(Function(f) f, StringComparer.Ordinal))
         CheckSummaries(folder, CheckRounds(folder, 5, 8, 300, ""))
+        ' Seeded once a run, the dice never roll the same twelve faces in a row twice.
+        Dim faces = Lines(folder, ".csv").Skip(1).SelectMany(Function(l) l.Split(","c).Skip(2)).Where(Function(c) c <> "").ToArray()
+        Assert.Equal(faces.Length - 11, Enumerable.Range(0, faces.Length - 11).Select(Function(i) String.Join(",", faces, i, 12)).Distinct().Count())
         Assert.Equal(100, CType(Window.Controls("ShoriBar"), ProgressBar).Value)
     End Sub
 
