@@ -126,14 +126,14 @@ Public Class Form1
                         End If
                         ' Each round's line is prefixed with the trial number and that round's
                         ' marked maximum, then the per-die faces.
-                        Sentence = CStr(Kaime) & "," & Format(Max_Dice, "00") & Sentence
+                        Sentence = Kaime & "," & Format(Max_Dice, "00") & Sentence
                         OUTPUT_FILE(Sentence, Hozon_file, Foru_name & "-" & Foru_number & ".csv")           '項目
                         Sentence = ""
                     Loop
                     ' The adopted result is ten per critical round plus the highest die of the
                     ' last round. For example, two criticals and a last-round best of 7 give 27.
                     Crit_Baka = Crit_Nankai * 10 + Max_Dice         '採用したダイス目
-                    Stck = CStr(Kaime) & "," & CStr(Crit_Baka)                'クリティカル値
+                    Stck = Kaime & "," & Crit_Baka                'クリティカル値
                     OUTPUT_FILE(Stck, Hozon_file, Foru_name & "-" & Foru_number & "-Lite.csv")         '簡易
                     If Hit_Check.Checked Then  'チェック入っていたらダメージ
                         Damage = 0
@@ -142,7 +142,7 @@ Public Class Form1
                         For k = 1 To Crit_Nankai + 1
                             Damage = Int(Rnd() * 10) + 1 + Damage
                         Next
-                        OUTPUT_FILE(CStr(Kaime) & "," & Format(Crit_Baka, "000") & "," & Format(Damage, "000"), Hozon_file, Foru_name & "-" & Foru_number & "-Damage.csv")
+                        OUTPUT_FILE(Kaime & "," & Format(Crit_Baka, "000") & "," & Format(Damage, "000"), Hozon_file, Foru_name & "-" & Foru_number & "-Damage.csv")
                     End If
 
                     '最大値
