@@ -1,9 +1,5 @@
 Public Class Form1
-    Dim Dice_Kazu As Double
-
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Dice_Kazu = Int(Val(F_Dice.Text))  'データ検証いらない
-
         ShoriBar.Style = ProgressBarStyle.Blocks
         DICE_PROG()
 
@@ -19,7 +15,6 @@ Public Class Form1
             Dim Damage As Long            '点数/
             Dim Average As Double
 
-            Dim Estim_Zantei As Boolean
             Dim Max_Dice As Long
 
             Dim Dice_Kazu_Jiyu As Long    '自由にセットしたダイスの個数
@@ -37,7 +32,6 @@ Public Class Form1
 
             Dim Hozon_file, Stck As String
 
-            Estim_Zantei = True
             j2 = True
             Sentence = ""
 
@@ -231,9 +225,6 @@ Public Class Form1
     ''' This opens, appends one line in Shift_JIS, and closes the file on every call.
     ''' </summary>
     Sub OUTPUT_FILE(Out As String, File_ad As String, File_name As String)       '出力
-        Dim i As Integer
-
-        i = FreeFile()
         Using sw As New System.IO.StreamWriter(File_ad & "\" & File_name, True,
                                               System.Text.Encoding.GetEncoding("shift_jis"))
             sw.WriteLine(Out)
