@@ -7,7 +7,7 @@ Public Class Form1
     Sub DICE_PROG()
         Try
             Dim k As Long, j As Long
-            Dim j2 As Boolean           '全部クリティカルですよ
+            Dim Crit_Tsuzuku As Boolean           '全部クリティカルですよ
             Dim Kaime As Long
 
             Dim Crit_Nankai As Long       'クリティカル値は何回？
@@ -22,17 +22,17 @@ Public Class Form1
             Dim Trial_Number As Long       '試行回数
             Dim Foru_name, Foru_number As String
             Dim Time As DateTime
-            Dim DICE() As Long, Sentence, Hozon_Bakahama As String
+            Dim DICE() As Long, Sentence, Hozon_Koumoku As String
 
             'クリティカル試行時の入れ物
-            Dim Crit_Baka As Long
+            Dim Saiyou_Dice As Long
 
             Dim Kaime_Bar As Long '回目
             Dim Estim_Chikuseki(99) As Long
 
             Dim Hozon_file, Stck As String
 
-            j2 = True
+            Crit_Tsuzuku = True
             Sentence = ""
 
             Dice_Kazu_Jiyu = Val(F_Dice.Text)
@@ -45,12 +45,12 @@ Public Class Form1
                 ' Dice use indices 1 to Dice_Kazu_Jiyu, and slots 0 and the last one stay zero.
                 ReDim DICE(Dice_Kazu_Jiyu + 1)   '1から始める
 
-                Hozon_Bakahama = ""
+                Hozon_Koumoku = ""
 
                 For j = 0 To Dice_Kazu_Jiyu + 1
                     DICE(j) = 0
                     If j > 0 And j <= Dice_Kazu_Jiyu Then
-                        Hozon_Bakahama = Hozon_Bakahama & ",D" & j
+                        Hozon_Koumoku = Hozon_Koumoku & ",D" & j
                     End If
                 Next
 
@@ -67,9 +67,9 @@ Public Class Form1
                 Foru_number = MAKE_FOLDER_NUMBER(Foru_name)
                 Hozon_file = MAKE_FOLDER(Foru_name, Foru_number)
 
-                Hozon_Bakahama = "試行回数,ダイス目" & Hozon_Bakahama
+                Hozon_Koumoku = "試行回数,ダイス目" & Hozon_Koumoku
                 ' Every write appends, so the header lines must be written before any data rows.
-                OUTPUT_FILE(Hozon_Bakahama, Hozon_file, Foru_name & "-" & Foru_number & ".csv")           '項目
+                OUTPUT_FILE(Hozon_Koumoku, Hozon_file, Foru_name & "-" & Foru_number & ".csv")           '項目
                 OUTPUT_FILE("試行回数,ダイス目", Hozon_file, Foru_name & "-" & Foru_number & "-Lite.csv")         '簡易
                 OUTPUT_FILE("ダイス目,出た数", Hozon_file, Foru_name & "-" & Foru_number & "-Est.csv")           '想像
                 If Hit_Check.Checked Then  'チェック入っていたらダメージ
@@ -79,7 +79,7 @@ Public Class Form1
                 Randomize()
                 For Kaime = 1 To Trial_Number       '1回目
                     Crit_Nankai = 0 'クリティカルした回数
-                    j2 = True
+                    Crit_Tsuzuku = True
 
                     ' Kaime runs from 1 to Trial_Number, so the value stays within the bar's
                     ' default 0 to 100 range.
@@ -87,7 +87,7 @@ Public Class Form1
                     ShoriBar.Value = Kaime_Bar
                     ShoriBar.Update()
 
-                    Do While j2 = True
+                    Do While Crit_Tsuzuku = True
                         Max_Dice = 0
                         For j = 1 To Dice_Kazu_Jiyu               'ダイス個数文ループ
                             ' In later rounds, DICE(j) still holds last round's face. Only dice
@@ -116,7 +116,7 @@ Public Class Form1
                         If Max_Dice = 10 And Dice_Crit <= 10 Then                    'クリティカルした時
                             Crit_Nankai = Crit_Nankai + 1          'クリティカルした回数を１増やす
                         Else                                        'クリティカル値ではない。
-                            j2 = False              'ループ抜け
+                            Crit_Tsuzuku = False              'ループ抜け
                         End If
                         ' Each round's line is prefixed with the trial number and that round's
                         ' marked maximum, then the per-die faces.
@@ -126,8 +126,8 @@ Public Class Form1
                     Loop
                     ' The adopted result is ten per critical round plus the highest die of the
                     ' last round. For example, two criticals and a last-round best of 7 give 27.
-                    Crit_Baka = Crit_Nankai * 10 + Max_Dice         '採用したダイス目
-                    Stck = Kaime & "," & Crit_Baka                'クリティカル値
+                    Saiyou_Dice = Crit_Nankai * 10 + Max_Dice         '採用したダイス目
+                    Stck = Kaime & "," & Saiyou_Dice                'クリティカル値
                     OUTPUT_FILE(Stck, Hozon_file, Foru_name & "-" & Foru_number & "-Lite.csv")         '簡易
                     If Hit_Check.Checked Then  'チェック入っていたらダメージ
                         Damage = 0
@@ -136,31 +136,31 @@ Public Class Form1
                         For k = 1 To Crit_Nankai + 1
                             Damage = Int(Rnd() * 10) + 1 + Damage
                         Next
-                        OUTPUT_FILE(Kaime & "," & Format(Crit_Baka, "000") & "," & Format(Damage, "000"), Hozon_file, Foru_name & "-" & Foru_number & "-Damage.csv")
+                        OUTPUT_FILE(Kaime & "," & Format(Saiyou_Dice, "000") & "," & Format(Damage, "000"), Hozon_file, Foru_name & "-" & Foru_number & "-Damage.csv")
                     End If
 
                     '最大値
                     If Kaime = 1 Then
-                        Max = Crit_Baka
-                        Min = Crit_Baka
+                        Max = Saiyou_Dice
+                        Min = Saiyou_Dice
                     Else                             '2回目以降
-                        If Crit_Baka > Max Then
-                            Max = Crit_Baka
+                        If Saiyou_Dice > Max Then
+                            Max = Saiyou_Dice
                         End If
-                        If Crit_Baka < Min Then
-                            Min = Crit_Baka
+                        If Saiyou_Dice < Min Then
+                            Min = Saiyou_Dice
                         End If
                     End If
-                    ' Index is Crit_Baka-1, so a result of 1 goes to slot 0. Every result of 100
+                    ' Index is Saiyou_Dice-1, so a result of 1 goes to slot 0. Every result of 100
                     ' or more is lumped into slot 99, which the Est file labels 100.
-                    If Crit_Baka < 100 Then
-                        Estim_Chikuseki(Crit_Baka - 1) = Estim_Chikuseki(Crit_Baka - 1) + 1    '想像に加算
+                    If Saiyou_Dice < 100 Then
+                        Estim_Chikuseki(Saiyou_Dice - 1) = Estim_Chikuseki(Saiyou_Dice - 1) + 1    '想像に加算
                     Else
                         Estim_Chikuseki(99) = Estim_Chikuseki(99) + 1    '最大値だったら意地で
                     End If
 
                     ' Average holds the running sum until the division after the loop.
-                    Average = Crit_Baka + Average
+                    Average = Saiyou_Dice + Average
                     For j = 0 To Dice_Kazu_Jiyu + 1
                         DICE(j) = 0     'クリティカル値残ってんけどなんで？
                     Next
